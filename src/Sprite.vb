@@ -1,0 +1,119 @@
+Imports DxLibDLL
+
+''' <summary>
+''' Base for drawn objects: position kept as doubles, size read from the image handle, and each move
+''' either clamped to the screen area or flagged as out.
+''' </summary>
+Public Class Sprite
+    Private fHandle As Integer
+    Private fX, fY, fW, fH As Double
+    Private fHosei As Integer
+    Private fOut As Integer
+
+    Public Sub Draw()
+        DX.DrawGraph(CInt(fX), CInt(fY), fHandle, 1)
+        '画像の表示座標を、Ｘ、Ｙに設定する。
+    End Sub
+
+    ''' <summary>
+    ''' Bounds are 0 to 640 across and 62 to 446 down. With Revise at 1 the position is pulled back
+    ''' inside; otherwise Out becomes 1. Only this method writes fOut, and it never sets it back to
+    ''' 0.
+    ''' </summary>
+    Public Sub Move(pVX As Double, pVY As Double)
+        fX = fX + pVX
+        fY = fY + pVY
+
+        If fX < 0 Then
+            If fHosei = 1 Then
+                fX = 0
+            Else
+                fOut = 1
+            End If
+        End If
+
+        If fX + fW > 640 Then
+            If fHosei = 1 Then
+                fX = 640 - fW
+            Else
+                fOut = 1
+            End If
+        End If
+
+        If fY < 62 Then
+            If fHosei = 1 Then
+                fY = 62
+            Else
+                fOut = 1
+            End If
+        End If
+
+        If fY + fH > 446 Then
+            If fHosei = 1 Then
+                fY = 446 - fH
+            Else
+                fOut = 1
+            End If
+        End If
+    End Sub
+
+    Property Handle()
+        Get
+            Return fHandle
+        End Get
+        Set(value)
+            ' Setting the handle also refreshes Width and Height, so it must happen before any
+            ' edge or collision test uses the size.
+            fHandle = CInt(value)
+            'Handle
+            DX.GetGraphSize(fHandle, fW, fH)
+            '画像サイズを取得
+        End Set
+    End Property
+
+    Property X() As Double
+        Get
+            Return fX
+        End Get
+        Set(value As Double)
+            fX = value
+        End Set
+    End Property
+
+    Property Y() As Double
+        Get
+            Return fY
+        End Get
+        Set(value As Double)
+            fY = value
+        End Set
+    End Property
+
+    ReadOnly Property Width()
+        Get
+            Return fW
+        End Get
+    End Property
+
+    ReadOnly Property Height()
+        Get
+            Return fH
+        End Get
+    End Property
+
+    Property Revise()
+        Get
+            Return fHosei
+        End Get
+        Set(value)
+            fHosei = CInt(value)
+        End Set
+    End Property
+
+    ReadOnly Property Out()
+        Get
+            Return fOut
+        End Get
+    End Property
+
+End Class
