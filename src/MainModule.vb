@@ -13,6 +13,7 @@ Module MainModule
     Sub Main()
         Form1.Hide() 'フォームを非表示にする。
 
+        ReadConfig()
         DxInit()
         ' FUNC_INIT is 0, so the first frame loads images and sound.
         Func = 0
