@@ -39,6 +39,9 @@ Public Class DX
     Private Shared ReadOnly fDraw As Graphics = Graphics.FromImage(fBack)
     Private Shared ReadOnly fFont As New Font(FontFamily.GenericSansSerif, 16, GraphicsUnit.Pixel)
     Private Shared fTransColor As Color = Color.Black
+    ''' <summary>
+    ''' Handle n is item n - 1, so that 0, like -1, is no handle, as in the library.
+    ''' </summary>
     Private Shared ReadOnly fGraphs As New List(Of Bitmap)
     Private Shared ReadOnly fSounds As New List(Of String)
 
@@ -105,13 +108,13 @@ Public Class DX
         Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is IOException
             Return -1
         End Try
-        Return fGraphs.Count - 1
+        Return fGraphs.Count
     End Function
 
     Public Shared Function GetGraphSize(grHandle As Integer, ByRef sizeX As Integer, ByRef sizeY As Integer) As Integer
-        If grHandle < 0 OrElse grHandle >= fGraphs.Count Then Return -1
-        sizeX = fGraphs(grHandle).Width
-        sizeY = fGraphs(grHandle).Height
+        If grHandle < 1 OrElse grHandle > fGraphs.Count Then Return -1
+        sizeX = fGraphs(grHandle - 1).Width
+        sizeY = fGraphs(grHandle - 1).Height
         Return 0
     End Function
 
@@ -124,8 +127,8 @@ Public Class DX
     ''' With transFlag not 0, pixels of the colour given to SetTransColor are left out.
     ''' </summary>
     Public Shared Function DrawGraph(x As Integer, y As Integer, grHandle As Integer, transFlag As Integer) As Integer
-        If grHandle < 0 OrElse grHandle >= fGraphs.Count Then Return -1
-        Dim graph As Bitmap = fGraphs(grHandle)
+        If grHandle < 1 OrElse grHandle > fGraphs.Count Then Return -1
+        Dim graph As Bitmap = fGraphs(grHandle - 1)
         Using attributes As New ImageAttributes()
             If transFlag <> 0 Then attributes.SetColorKey(fTransColor, fTransColor)
             fDraw.DrawImage(graph, New Rectangle(x, y, graph.Width, graph.Height), 0, 0, graph.Width, graph.Height, GraphicsUnit.Pixel, attributes)
@@ -162,17 +165,17 @@ Public Class DX
     Public Shared Function LoadSoundMem(fileName As String) As Integer
         If Not File.Exists(fileName.Replace("\"c, "/"c)) Then Return -1
         fSounds.Add(fileName)
-        Return fSounds.Count - 1
+        Return fSounds.Count
     End Function
 
     ''' <summary>
     ''' There is no audio device: a loaded sound plays and stops in name only.
     ''' </summary>
     Public Shared Function PlaySoundMem(soundHandle As Integer, playType As Integer) As Integer
-        Return If(soundHandle >= 0 AndAlso soundHandle < fSounds.Count, 0, -1)
+        Return If(soundHandle >= 1 AndAlso soundHandle <= fSounds.Count, 0, -1)
     End Function
 
     Public Shared Function StopSoundMem(soundHandle As Integer) As Integer
-        Return If(soundHandle >= 0 AndAlso soundHandle < fSounds.Count, 0, -1)
+        Return If(soundHandle >= 1 AndAlso soundHandle <= fSounds.Count, 0, -1)
     End Function
 End Class
