@@ -52,6 +52,7 @@ Public Class GameTests
     <Fact>
     Public Sub StartOnTheTitleBeginsStageOneWithANewPlayer()
         NextStage()
+        StageInit()
         GetMerry().Damage()
         Func = FUNC_TITLE
         Press(Keys.Space)
