@@ -10,11 +10,11 @@
 Public Class GameTests
     Shared Sub New()
         Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory)
-        ReadConfig()
         ImageLoad()
     End Sub
 
     Public Sub New()
+        ReadConfig()
         Press()
         vPush = False
         PlayInit()
@@ -31,6 +31,23 @@ Public Class GameTests
         For i As Integer = 1 To pCount
             MerryMove()
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs pRead in a new working folder that holds only pFile, with pText in it.
+    ''' </summary>
+    Private Shared Sub InFolderWith(pFile As String, pText As String, pRead As Action)
+        Dim vHome As String = Directory.GetCurrentDirectory()
+        Dim vDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(vDir)
+        File.WriteAllText(Path.Combine(vDir, pFile), pText)
+        Try
+            Directory.SetCurrentDirectory(vDir)
+            pRead()
+        Finally
+            Directory.SetCurrentDirectory(vHome)
+            Directory.Delete(vDir, True)
+        End Try
     End Sub
 
     Private Shared Function GameWindow() As Form
@@ -221,27 +238,16 @@ Public Class GameTests
 
     <Fact>
     Public Sub ConfigIniSetsTheWindowRateAndButtons()
-        Dim vHome As String = Directory.GetCurrentDirectory()
-        Dim vDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(vDir)
-        File.WriteAllText(Path.Combine(vDir, "config.ini"), "WindowMode=0" & vbLf & "Title=A=B" & vbLf & "FPS=30" & vbLf & "ShowFPS=1" & vbLf & "JumpBtn=2" & vbLf)
-        Try
-            Directory.SetCurrentDirectory(vDir)
-            ReadConfig()
-            Assert.Equal({0, 30, DTRUE, 2}, {WindowMode, FPS(), ShowFPS(), JumpBtn})
-            Assert.Equal("A=B", sTitle)
-            Press(Keys.Z)
-            MoveFrames(2)
-            Assert.Equal(320.0, GetMerry().Y)
-            Press(Keys.C)
-            MoveFrames(2)
-            Assert.Equal(307.0, GetMerry().Y)
-        Finally
-            Directory.SetCurrentDirectory(vHome)
-            Directory.Delete(vDir, True)
-            ReadConfig()
-        End Try
         Assert.Equal({1, 60, DFALSE, 0, 1}, {WindowMode, FPS(), ShowFPS(), JumpBtn, DashBtn})
+        InFolderWith("config.ini", "WindowMode=0" & vbLf & "Title=A=B" & vbLf & "FPS=30" & vbLf & "ShowFPS=1" & vbLf & "JumpBtn=2", AddressOf ReadConfig)
+        Assert.Equal({0, 30, DTRUE, 2}, {WindowMode, FPS(), ShowFPS(), JumpBtn})
+        Assert.Equal("A=B", sTitle)
+        Press(Keys.Z)
+        MoveFrames(2)
+        Assert.Equal(320.0, GetMerry().Y)
+        Press(Keys.C)
+        MoveFrames(2)
+        Assert.Equal(307.0, GetMerry().Y)
     End Sub
 
     <Fact>
@@ -288,17 +294,7 @@ Public Class GameTests
 
     <Fact>
     Public Sub AShortMapLineReadsAsEmptyTiles()
-        Dim vHome As String = Directory.GetCurrentDirectory()
-        Dim vDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(vDir)
-        File.WriteAllLines(Path.Combine(vDir, "01.txt"), Enumerable.Repeat("11", 12))
-        Try
-            Directory.SetCurrentDirectory(vDir)
-            MapLoad()
-        Finally
-            Directory.SetCurrentDirectory(vHome)
-            Directory.Delete(vDir, True)
-        End Try
+        InFolderWith("01.txt", String.Join(vbLf, Enumerable.Repeat("11", 12)), AddressOf MapLoad)
         Assert.Equal({1, 0}, {Chip(1, 5), Chip(2, 5)})
         DrawMap()
     End Sub
