@@ -38,12 +38,23 @@ Public Class DX
     Private Shared ReadOnly fBack As New Bitmap(640, 480)
     Private Shared ReadOnly fDraw As Graphics = Graphics.FromImage(fBack)
     Private Shared ReadOnly fFont As New Font(FontFamily.GenericSansSerif, 16, GraphicsUnit.Pixel)
-    Private Shared fTransColor As Color = Color.Black
+    ''' <summary>
+    ''' Leaves out the colour given to SetTransColor; black until then.
+    ''' </summary>
+    Private Shared ReadOnly fTrans As New ImageAttributes()
     ''' <summary>
     ''' Handle n is item n - 1, so that 0, like -1, is no handle, as in the library.
     ''' </summary>
     Private Shared ReadOnly fGraphs As New List(Of Bitmap)
     Private Shared ReadOnly fSounds As New List(Of String)
+
+    Private Shared Function IsHandle(Of T)(items As List(Of T), handle As Integer) As Boolean
+        Return handle >= 1 AndAlso handle <= items.Count
+    End Function
+
+    Shared Sub New()
+        fTrans.SetColorKey(Color.Black, Color.Black)
+    End Sub
 
     Public Shared Function ChangeWindowMode(flag As Integer) As Integer
         fWindowMode = flag
@@ -112,14 +123,15 @@ Public Class DX
     End Function
 
     Public Shared Function GetGraphSize(grHandle As Integer, ByRef sizeX As Integer, ByRef sizeY As Integer) As Integer
-        If grHandle < 1 OrElse grHandle > fGraphs.Count Then Return -1
+        If Not IsHandle(fGraphs, grHandle) Then Return -1
         sizeX = fGraphs(grHandle - 1).Width
         sizeY = fGraphs(grHandle - 1).Height
         Return 0
     End Function
 
     Public Shared Function SetTransColor(red As Integer, green As Integer, blue As Integer) As Integer
-        fTransColor = Color.FromArgb(red, green, blue)
+        Dim transColor As Color = Color.FromArgb(red, green, blue)
+        fTrans.SetColorKey(transColor, transColor)
         Return 0
     End Function
 
@@ -127,12 +139,14 @@ Public Class DX
     ''' With transFlag not 0, pixels of the colour given to SetTransColor are left out.
     ''' </summary>
     Public Shared Function DrawGraph(x As Integer, y As Integer, grHandle As Integer, transFlag As Integer) As Integer
-        If grHandle < 1 OrElse grHandle > fGraphs.Count Then Return -1
+        If Not IsHandle(fGraphs, grHandle) Then Return -1
         Dim graph As Bitmap = fGraphs(grHandle - 1)
-        Using attributes As New ImageAttributes()
-            If transFlag <> 0 Then attributes.SetColorKey(fTransColor, fTransColor)
-            fDraw.DrawImage(graph, New Rectangle(x, y, graph.Width, graph.Height), 0, 0, graph.Width, graph.Height, GraphicsUnit.Pixel, attributes)
-        End Using
+        Dim place As New Rectangle(x, y, graph.Width, graph.Height)
+        If transFlag = 0 Then
+            fDraw.DrawImage(graph, place)
+        Else
+            fDraw.DrawImage(graph, place, 0, 0, graph.Width, graph.Height, GraphicsUnit.Pixel, fTrans)
+        End If
         Return 0
     End Function
 
@@ -172,10 +186,10 @@ Public Class DX
     ''' There is no audio device: a loaded sound plays and stops in name only.
     ''' </summary>
     Public Shared Function PlaySoundMem(soundHandle As Integer, playType As Integer) As Integer
-        Return If(soundHandle >= 1 AndAlso soundHandle <= fSounds.Count, 0, -1)
+        Return If(IsHandle(fSounds, soundHandle), 0, -1)
     End Function
 
     Public Shared Function StopSoundMem(soundHandle As Integer) As Integer
-        Return If(soundHandle >= 1 AndAlso soundHandle <= fSounds.Count, 0, -1)
+        Return If(IsHandle(fSounds, soundHandle), 0, -1)
     End Function
 End Class
