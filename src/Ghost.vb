@@ -23,7 +23,7 @@ Public Class Ghost
         Dim hid As Integer = 2 + fDir
 
         ' Y is in map coordinates (row = Y / 32), so the draw adds the 62-pixel top offset.
-        mDrawGraph(CInt(X), CInt(62 + Y), CharaHandle(hid), True)
+        mDrawGraph(CInt(X), CInt(GAME_TOP + Y), CharaHandle(hid), True)
     End Sub
 
     Public Sub MoveEx()

@@ -1,7 +1,6 @@
 Module HitCheckModule
     Public Sub HitCheck()
-        ' 0 to 99 matches GHOST_MAX - 1.
-        For id As Integer = 0 To 99
+        For id As Integer = 0 To GHOST_MAX - 1
             If GhostExists(id) Then
                 Dim objM As Sprite = GetMerry()
                 Dim objG As Sprite = getGhost(id)

@@ -15,8 +15,8 @@ Module MainModule
 
         ReadConfig()
         DxInit()
-        ' FUNC_INIT is 0, so the first frame loads images and sound.
-        Func = 0
+        ' The first frame loads images and sound.
+        Func = FUNC_INIT
         oFPS = New FPSControl.FPSCtrl(60, 60)
         oFPS.TargetFPS = FPS()
 
@@ -95,7 +95,7 @@ Module MainModule
     'ゲームタイトル画面
     Public Sub Title()
         '----表示--------------------------------------
-        DX.DrawGraph(0, 0, hndTitle, 0)
+        DX.DrawGraph(0, 0, hndTitle, DFALSE)
         '----キー--------------------------------------
         Dim vJoy As JoyPadInfo
         vJoy = Stick()

@@ -40,10 +40,10 @@ Public Class Merry
         If fInvinsible <> 0 Then
             ' Blinks while invincible by drawing only on even frames.
             If vGameTime Mod 2 = 0 Then
-                mDrawGraph(CInt(X), CInt(62 + Y), CharaHandle(fDir), DTRUE)
+                mDrawGraph(CInt(X), CInt(GAME_TOP + Y), CharaHandle(fDir), DTRUE)
             End If
         Else
-            mDrawGraph(CInt(X), CInt(62 + Y), CharaHandle(fDir), DTRUE)
+            mDrawGraph(CInt(X), CInt(GAME_TOP + Y), CharaHandle(fDir), DTRUE)
         End If
     End Sub
 

@@ -11,7 +11,7 @@ Public Class Sprite
     Private fOut As Integer
 
     Public Sub Draw()
-        DX.DrawGraph(CInt(fX), CInt(fY), fHandle, 1)
+        DX.DrawGraph(CInt(fX), CInt(fY), fHandle, DTRUE)
         '画像の表示座標を、Ｘ、Ｙに設定する。
     End Sub
 
@@ -24,35 +24,35 @@ Public Class Sprite
         fX = fX + pVX
         fY = fY + pVY
 
-        If fX < 0 Then
-            If fHosei = 1 Then
-                fX = 0
+        If fX < SCREEN_X Then
+            If fHosei = DTRUE Then
+                fX = SCREEN_X
             Else
-                fOut = 1
+                fOut = DTRUE
             End If
         End If
 
-        If fX + fW > 640 Then
-            If fHosei = 1 Then
-                fX = 640 - fW
+        If fX + fW > SCREEN_X + SCREEN_W Then
+            If fHosei = DTRUE Then
+                fX = SCREEN_X + SCREEN_W - fW
             Else
-                fOut = 1
+                fOut = DTRUE
             End If
         End If
 
-        If fY < 62 Then
-            If fHosei = 1 Then
-                fY = 62
+        If fY < SCREEN_Y Then
+            If fHosei = DTRUE Then
+                fY = SCREEN_Y
             Else
-                fOut = 1
+                fOut = DTRUE
             End If
         End If
 
-        If fY + fH > 446 Then
-            If fHosei = 1 Then
-                fY = 446 - fH
+        If fY + fH > SCREEN_Y + SCREEN_H Then
+            If fHosei = DTRUE Then
+                fY = SCREEN_Y + SCREEN_H - fH
             Else
-                fOut = 1
+                fOut = DTRUE
             End If
         End If
     End Sub
