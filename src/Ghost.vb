@@ -20,10 +20,8 @@ Public Class Ghost
 
     Public Sub DrawEx()
         ' fDir 0 draws image 2 and fDir 1 draws image 3.
-        Dim hid As Integer = 2 + fDir
-
         ' Y is in map coordinates (row = Y / 32), so the draw adds the 62-pixel top offset.
-        mDrawGraph(CInt(X), CInt(GAME_TOP + Y), CharaHandle(hid), True)
+        mDrawGraph(CInt(X), CInt(GAME_TOP + Y), CharaHandle(2 + fDir), True)
     End Sub
 
     Public Sub MoveEx()

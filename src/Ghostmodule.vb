@@ -5,11 +5,11 @@ Module GhostModule
     ''' </summary>
     Private oGhost(GHOST_MAX) As Ghost
 
-    Public Sub GhostCreate(pX As Double, pY As Double, pDir As Double)
+    Public Sub GhostCreate(pX As Double, pY As Double, pDir As Integer)
         ' When no slot is free the ghost is not created and no error is raised.
         Dim id As Integer = GhostID()
         If id <> -1 Then
-            oGhost(id) = New Ghost(pX, pY, CInt(pDir))
+            oGhost(id) = New Ghost(pX, pY, pDir)
         End If
     End Sub
 

@@ -14,9 +14,9 @@ Module MapModule
 
     Public Sub MapLoad()
         ' Stage 3 reads ".\03.txt" from the working directory.
-        Dim vDir As String = ".\" & Format(vStage, "00") & ".txt"
+        Dim vPath As String = ".\" & Format(vStage, "00") & ".txt"
 
-        Dim MapFile As New StreamReader(vDir)
+        Dim MapFile As New StreamReader(vPath)
 
         Dim x, y As Integer
         ' 12 lines of 20 characters, one tile per character. A line shorter than 20 leaves empty
@@ -79,14 +79,14 @@ Module MapModule
 
         ' Layout of "pos03.txt": first line "pow,x,y" in tiles, then the ghost count, then one
         ' "x,y,dir" line per ghost.
-        Dim vDir As String = "pos" & Format(vStage, "00") & ".txt"
+        Dim vPath As String = "pos" & Format(vStage, "00") & ".txt"
         Dim FileData As StreamReader
-        FileData = New StreamReader(vDir)
+        FileData = New StreamReader(vPath)
         Dim vData As String
 
         vData = FileData.ReadLine
         Dim vElement() As String
-        vElement = vData.Split(CChar(","))
+        vElement = vData.Split(","c)
 
         '----プレイヤー座標設定----------------------------------------------------------
         vPow = CInt(Val(vElement(0)))
@@ -102,7 +102,7 @@ Module MapModule
             For vCnt As Integer = 1 To vInt
                 vData = FileData.ReadLine
                 Dim vArray() As String
-                vArray = vData.Split(CChar(","))
+                vArray = vData.Split(","c)
                 Dim gX As Double = Val(vArray(0)) * CHIPSIZE
                 Dim gY As Double = Val(vArray(1)) * CHIPSIZE
                 Dim gD As Integer = CInt(Val(vArray(2)))

@@ -51,9 +51,8 @@ Module MerryModule
         Dim hRed = mGetColor(255, 0, 0)
         Dim hWhite = mGetColor(255, 255, 255)
         mDrawString(0, 0, "HP", hRed)
-        Dim vPow As String = "●"
         ' One ● per HP point, so HP 5 gives "●●●●●".
-        Dim vStr As String = New String(vPow(0), oMerry.HP)
+        Dim vStr As String = New String("●"c, oMerry.HP)
         mDrawString(30, 0, vStr, hWhite)
 
         mDrawString(550, 0, "STAGE ", hRed)

@@ -7,7 +7,7 @@ Imports DxLibDLL
 Public Class Sprite
     Private fHandle As Integer
     Private fX, fY, fW, fH As Double
-    Private fHosei As Integer
+    Private fRevise As Integer
     Private fOut As Integer
 
     Public Sub Draw()
@@ -25,7 +25,7 @@ Public Class Sprite
         fY = fY + pVY
 
         If fX < SCREEN_X Then
-            If fHosei = DTRUE Then
+            If fRevise = DTRUE Then
                 fX = SCREEN_X
             Else
                 fOut = DTRUE
@@ -33,7 +33,7 @@ Public Class Sprite
         End If
 
         If fX + fW > SCREEN_X + SCREEN_W Then
-            If fHosei = DTRUE Then
+            If fRevise = DTRUE Then
                 fX = SCREEN_X + SCREEN_W - fW
             Else
                 fOut = DTRUE
@@ -41,7 +41,7 @@ Public Class Sprite
         End If
 
         If fY < SCREEN_Y Then
-            If fHosei = DTRUE Then
+            If fRevise = DTRUE Then
                 fY = SCREEN_Y
             Else
                 fOut = DTRUE
@@ -49,7 +49,7 @@ Public Class Sprite
         End If
 
         If fY + fH > SCREEN_Y + SCREEN_H Then
-            If fHosei = DTRUE Then
+            If fRevise = DTRUE Then
                 fY = SCREEN_Y + SCREEN_H - fH
             Else
                 fOut = DTRUE
@@ -57,14 +57,14 @@ Public Class Sprite
         End If
     End Sub
 
-    Property Handle()
+    Property Handle() As Integer
         Get
             Return fHandle
         End Get
-        Set(value)
+        Set(value As Integer)
             ' Setting the handle also refreshes Width and Height, so it must happen before any
             ' edge or collision test uses the size.
-            fHandle = CInt(value)
+            fHandle = value
             'Handle
             DX.GetGraphSize(fHandle, fW, fH)
             '画像サイズを取得
@@ -89,28 +89,28 @@ Public Class Sprite
         End Set
     End Property
 
-    ReadOnly Property Width()
+    ReadOnly Property Width() As Double
         Get
             Return fW
         End Get
     End Property
 
-    ReadOnly Property Height()
+    ReadOnly Property Height() As Double
         Get
             Return fH
         End Get
     End Property
 
-    Property Revise()
+    Property Revise() As Integer
         Get
-            Return fHosei
+            Return fRevise
         End Get
-        Set(value)
-            fHosei = CInt(value)
+        Set(value As Integer)
+            fRevise = value
         End Set
     End Property
 
-    ReadOnly Property Out()
+    ReadOnly Property Out() As Integer
         Get
             Return fOut
         End Get
